@@ -1,0 +1,16 @@
+Namespace ImageProWebActiveX
+Public Interface AxMyControl
+    Sub ExecuteCommand(ByVal CommandID As Integer, ByVal CommandParam As String)
+    Function ExecuteFunction(ByVal CommandID As Integer, ByVal CommandParam As String) As String
+    Event HandleEvent(ByVal EventID As Integer, ByVal EventParam As String)
+    Property WadoURL() As String
+    Property UpdateURL() As String
+    Property MinVersion() As Integer
+    Function LoadAssembly() As Integer
+    Function UnloadAssembly() As Integer
+    Sub SetSettingValue(ByVal strKey As String, ByVal strValue As String)
+    Function CheckUpdate() As String
+    Function PerformUpdate() As String
+    Function Available(ByVal iInput As Integer) As Integer
+End Interface
+End Namespace
