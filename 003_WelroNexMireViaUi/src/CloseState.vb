@@ -5,4 +5,5 @@ Public Enum CloseState As Integer
     Cancel = 0
     Ready = 1
     ContinueLater = 2
+    Idle
 End Enum

@@ -107,7 +107,12 @@ Public Class RecControl
 
     End Property
 
-    Public Property StartHidden() As Integer
+    Public Enum HiddenState
+        Show
+        Hide
+    End Enum
+
+    Public Property StartHidden() As HiddenState
         Get
             If bStartHidden Then
                 Return 1
@@ -116,7 +121,7 @@ Public Class RecControl
             End If
 
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As HiddenState)
             ' Any non-zero value hides the control at once. Cancel discards without uploading.
             bStartHidden = (Not value = 0)
             If bStartHidden Then
@@ -353,6 +358,8 @@ Public Class RecControl
                 MinimumSize = New System.Drawing.Size(MinimumSize.Width, 85)
             End If
         End If
+        ' Init shows the control, so a pending StartHidden must not close it again when it loads.
+        bStartHidden = False
         Show()
         iCurrentPatid = patid
         iCurrentDiaid = diaid

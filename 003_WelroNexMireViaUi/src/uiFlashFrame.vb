@@ -144,6 +144,19 @@ Partial Public Class uiFlashFrame
         FlashIntervall = FlashIntervall
         FlashLong = FlashLong
     End Sub
+    ''' <summary>
+    ''' The frame in cntrlFlash's coordinates: along the inside of cntrl's client area, or around
+    ''' cntrl's bounds on its parent. The pen is centred on the line, hence the half width.
+    ''' </summary>
+    Private Sub SetRectangle()
+        If cntrl Is Nothing Then Return
+        Dim iHalf As Integer = iBorderWidth \ 2
+        If bInsideControl Then
+            rectFrame = New Rectangle(iHalf, iHalf, cntrl.ClientSize.Width - iBorderWidth, cntrl.ClientSize.Height - iBorderWidth)
+        Else
+            rectFrame = Rectangle.Inflate(cntrl.Bounds, iHalf, iHalf)
+        End If
+    End Sub
     '------------------------------------------------------------------------
     '------------------------------------------------------------------------
     Public Property Control() As Control

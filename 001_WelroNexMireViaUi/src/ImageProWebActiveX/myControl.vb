@@ -203,7 +203,7 @@ Public Class myControl
             Dim regkey As Microsoft.Win32.RegistryKey
             Dim InprocServer32 As Microsoft.Win32.RegistryKey
 
-            Dim strKey As New System.Text.StringBuilder(GetType(myControl).GUID.ToString("B"))
+            Dim strKey As New System.Text.StringBuilder(key)
             strKey.Replace("HKEY_CLASSES_ROOT\", "")
             regkeyCLSID = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(strKey.ToString, True)
 
@@ -232,7 +232,7 @@ Public Class myControl
 
         Try
             Dim regkeyCLSID As Microsoft.Win32.RegistryKey
-            Dim strKey As New System.Text.StringBuilder(GetType(myControl).GUID.ToString("B"))
+            Dim strKey As New System.Text.StringBuilder(key)
             strKey.Replace("HKEY_CLASSES_ROOT\", "")
 
             regkeyCLSID = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(strKey.ToString, True)

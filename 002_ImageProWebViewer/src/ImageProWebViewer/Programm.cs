@@ -265,7 +265,7 @@ namespace ImageProWebViewer
       strPatID = lstParams[0];
       dt = DateTime.Parse(lstParams[1]);
       strPatName = lstParams[2];
-      _objUIMain.AddPatient(strPatID, dt, strPatName);
+      _objUIMain.AddPatient(strPatName, dt, strPatID);
     }
 
     private void AddStudy(string strParam)
@@ -296,7 +296,7 @@ namespace ImageProWebViewer
       iNoSeries = int.Parse(lstParams[6]);
       if (lstParams.Length >= 8)
         strReferingPysician = lstParams[7];
-      _objUIMain.AddStudy(strPatID, strStudyID, strAccessionNumber, strStudyDescription, tmExamdate, strType, iNoSeries, strReferingPysician);
+      _objUIMain.AddStudy(strPatID, strStudyID, strType, strStudyDescription, tmExamdate, strAccessionNumber, iNoSeries, strReferingPysician);
     }
 
     private void AddSerie(string strParam)

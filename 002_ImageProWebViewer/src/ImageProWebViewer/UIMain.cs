@@ -261,21 +261,21 @@ namespace ImageProWebViewer
             // the key.
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     Programm.Log("HandleKeyPressed_ToggleRecord Status ist Ready, also wird Record() aufgerufen");                    
                     recControl1.HandleButtonPress_Record();
                     break;
 
-                case RecControl.enumStatus.Recording:
+                case RecControl.enumStatus.eRecording:
                     Programm.Log("HandleKeyPressed_ToggleRecord Status ist Recording, also wird Stop() aufgerufen");                    
                     recControl1.HandleButtonPress_Stop();
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     break;
                 default:
                     break;
@@ -288,20 +288,20 @@ namespace ImageProWebViewer
             if (recControl1 == null) return;
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     // In Idle the play key sends Stop, and only Ready starts playback.
                     recControl1.HandleButtonPress_Stop();
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     recControl1.HandleButtonPress_Play();
                     break;
 
-                case RecControl.enumStatus.Recording:
+                case RecControl.enumStatus.eRecording:
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     break;
                 default:
                     break;
@@ -313,19 +313,19 @@ namespace ImageProWebViewer
             if (recControl1 == null) return;
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     recControl1.HandleButtonPress_Wind(-2); // bis zum ersten Knopf
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     recControl1.HandleButtonPress_Wind(-2); // bis zum ersten Knopf
                     break;
 
-                case RecControl.enumStatus.Recording:
+                case RecControl.enumStatus.eRecording:
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     break;
                 default:
                     break;
@@ -336,19 +336,19 @@ namespace ImageProWebViewer
             if (recControl1 == null) return;
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     // Winding forward and back with 2 / -2 is allowed only in Idle or Ready.
                     recControl1.HandleButtonPress_Wind(2);
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     recControl1.HandleButtonPress_Wind(2);
                     break;
-                    case RecControl.enumStatus.Recording:
+                    case RecControl.enumStatus.eRecording:
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     break;
                 default:
                     break;
@@ -359,16 +359,16 @@ namespace ImageProWebViewer
             if (recControl1 == null) return;
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     break;
-                case RecControl.enumStatus.Recording:
+                case RecControl.enumStatus.eRecording:
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     // Stopping a wind applies only while winding.
                     recControl1.HandleButtonPress_WindStop();
                     break;
@@ -382,21 +382,21 @@ namespace ImageProWebViewer
             if (recControl1 == null) return;
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     recControl1.HandleButtonPress_Ready();
                     break;
 
-                case RecControl.enumStatus.Recording:
+                case RecControl.enumStatus.eRecording:
                     // While recording, the recording is stopped first and then marked ready.
                     recControl1.HandleButtonPress_Stop();
                     recControl1.HandleButtonPress_Ready();
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     break;
                 default:
                     break;
@@ -407,19 +407,19 @@ namespace ImageProWebViewer
             if (recControl1 == null) return;
             switch (recControl1.Status)
             {
-                case RecControl.enumStatus.nichtBereit:
+                case RecControl.enumStatus.eNotReady:
                     break;
-                case RecControl.enumStatus.Idle:
+                case RecControl.enumStatus.ePlaying:
                     break;
-                case RecControl.enumStatus.Ready:
+                case RecControl.enumStatus.eReady:
                     // Reports open only while the report button is visible, which means reports
                     // were found.
                     if (btnBefund.Visible) btnBefund_Click(sender, e);
                     break;
-                case RecControl.enumStatus.Recording:
+                case RecControl.enumStatus.eRecording:
                     break;
 
-                case RecControl.enumStatus.Winding:
+                case RecControl.enumStatus.eSpooling:
                     break;
                 default:
                     break;
@@ -873,16 +873,17 @@ namespace ImageProWebViewer
         {
             recControl1.ArrangeButtons();
 
-            int iBottom = panel1.Bottom;
-
-            // Grid etwas verkleinern, damit viel Platz für den Recorder ist.
-            panel1.Location = new Point(panel1.Left, panel1.Top + recControl1.MinimumSize.Height);
-            panel1.Height = iBottom - panel1.Top;
-
             recControl1.UserID = Programm.RecorderUserId;
             recControl1.WebServiceURL = Programm.RecorderWebserviceUrl;
 
+            // Init gives the recorder back the height that closing it took.
             recControl1.Init(iPatid, iDiaid);
+
+            int iBottom = panel1.Bottom;
+
+            // Grid etwas verkleinern, damit viel Platz für den Recorder ist.
+            panel1.Location = new Point(panel1.Left, recControl1.Bottom);
+            panel1.Height = iBottom - panel1.Top;
         }
 
         /// <summary>
@@ -891,6 +892,7 @@ namespace ImageProWebViewer
         public void RecorderClose()
         {
             recControl1.Close(WelroNex.MireVia.Ui.CloseState.Idle);
+            HideRecControl();
         }
 
         /// <summary>
