@@ -432,17 +432,24 @@ namespace ImageProWebViewer
     }
 
     /// <summary>
+    /// The thumbnail loader logs from its own thread, so writes to a log file take turns.
+    /// </summary>
+    private static readonly object objLogLock = new object();
+
+    /// <summary>
     /// Each entry is a timestamp, a tab and the text, appended to a file beside the executing
     /// assembly; a write failure throws to the caller.
     /// </summary>
     public static void Log(string strText)
     {
-      File.AppendAllText(Programm.AbsolutePath("log.log"), DateTime.Now.ToString() + "\t" + strText + Environment.NewLine);
+      lock (objLogLock)
+        File.AppendAllText(Programm.AbsolutePath("log.log"), DateTime.Now.ToString() + "\t" + strText + Environment.NewLine);
     }
 
     public static void LogRecorder(string strText)
     {
-      File.AppendAllText(Programm.AbsolutePath("logRecorder.log"), DateTime.Now.ToString() + "\t" + strText + Environment.NewLine);
+      lock (objLogLock)
+        File.AppendAllText(Programm.AbsolutePath("logRecorder.log"), DateTime.Now.ToString() + "\t" + strText + Environment.NewLine);
     }
 
     public static string AbsolutePath(string strFilename)
