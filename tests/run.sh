@@ -13,7 +13,7 @@ rm -f bin/*.Tests.xml
 for tests in bin/*.Tests.dll; do
   xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$tests" -noshadow -noappdomain -parallel none -xml "${tests%.dll}.xml" "$@" || rc=1
 done
-count() { cat bin/*.Tests.xml 2>/dev/null | grep -o '<assembly [^>]*' | grep -o " $1=\"[0-9]*\"" | grep -o '[0-9]*' | paste -sd+ | bc; }
+count() { cat bin/*.Tests.xml 2>/dev/null | grep -o '<assembly [^>]*' | grep -o " $1=\"[0-9]*\"" | tr -dc '0-9\n' | awk '{ s += $1 } END { print s + 0 }'; }
 passed=$(count passed)
 failed=$(count failed)
 echo "${passed:-0} passed, ${failed:-0} failed"
