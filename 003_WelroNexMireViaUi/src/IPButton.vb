@@ -23,8 +23,13 @@ Partial Public Class IPButton
         Dim r As New Rectangle(New Point(0, 0), Size)
         ' Top edge is grey 126 and bottom is grey 43, so at the default 128x49 size the shade
         ' darkens over 49 pixels.
-        Dim b As Brush = New LinearGradientBrush(r, Color.FromArgb(126, 126, 126), Color.FromArgb(43, 43, 43), LinearGradientMode.Vertical)
-        g.FillRectangle(b, r)
+        Using b As Brush = New LinearGradientBrush(r, Color.FromArgb(126, 126, 126), Color.FromArgb(43, 43, 43), LinearGradientMode.Vertical)
+            g.FillRectangle(b, r)
+        End Using
+        ' The gradient covers what the base painted, so the image, caption and focus cue go on top.
+        If Image IsNot Nothing Then g.DrawImage(Image, (Width - Image.Width) \ 2, (Height - Image.Height) \ 2)
+        TextRenderer.DrawText(g, Text, Font, r, ForeColor)
+        If Focused AndAlso ShowFocusCues Then ControlPaint.DrawFocusRectangle(g, Rectangle.Inflate(r, -3, -3))
 
     End Sub
 

@@ -236,7 +236,8 @@ Public Class RecControl
     End Sub
     Public Sub HandleButtonPress_Later()
         Close(CloseState.ContinueLater)
-        RaiseEvent EventDictateDone()
+        ' A failed upload leaves the control ready with its recording, and the dictation not done.
+        If eState = enumStatus.eNotReady Then RaiseEvent EventDictateDone()
     End Sub
 
     Private Sub btnFirst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFirst.Click
@@ -271,7 +272,7 @@ Public Class RecControl
     End Sub
     Public Sub HandleButtonPress_Ready()
         Close(CloseState.Ready)
-        RaiseEvent EventDictateDone()
+        If eState = enumStatus.eNotReady Then RaiseEvent EventDictateDone()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
@@ -429,6 +430,10 @@ Public Class RecControl
             End If
         Catch ex As Exception
             DoLog("Init: " & ex.ToString & ", Stacktrace: " & Environment.StackTrace)
+            ' Not ready, so a partly loaded dictation cannot be saved over the stored one.
+            SetStatustext("Fehler beim Laden")
+            SetState(enumStatus.eNotReady)
+            Return
         Finally
             If Not xr Is Nothing Then
                 xr.Dispose()
@@ -450,9 +455,10 @@ Public Class RecControl
     ''' below and the upload call both use the parameter.
     ''' </summary>
     Public Sub Close(ByVal eState As CloseState)
-        ' Playback or recording is stopped first, so the stream no longer changes while it is
-        ' copied and sent.
+        ' Playback, recording or winding is stopped first, so the stream no longer changes while
+        ' it is copied and sent.
         btnStop_Click(Me, EventArgs.Empty)
+        HandleButtonPress_WindStop()
 
         Select Case eState
             Case CloseState.Cancel
@@ -464,6 +470,10 @@ Public Class RecControl
 
                     xr = New MireViaRemote.XrDictateRemote
                     xr.Url = WebServiceURL
+                    xr.Proxy = WebProxy.GetDefaultProxy()
+                    If Not xr.Proxy Is Nothing Then
+                        xr.Proxy.Credentials = CredentialCache.DefaultCredentials
+                    End If
 
                     Dim buf() As Byte = objStream.ToArray
                     DoLog("Close: Speichere {0} bytes", buf.Length)
@@ -491,6 +501,8 @@ Public Class RecControl
                     xr.SetDictateCloseTmpFile(iCurrentPatid, iCurrentDiaid, UserIDInt, eState, strTmpFileName, objFormat.nSamplesPerSec, objFormat.wBitsPerSample, objFormat.nChannels)
                 Catch ex As Exception
                     DoLog("Close: " & ex.ToString & ", Stacktrace: " & Environment.StackTrace)
+                    SetStatustext("Fehler beim Speichern")
+                    Return
                 Finally
                     If Not xr Is Nothing Then
                         xr.Dispose()
@@ -612,6 +624,8 @@ Public Class RecControl
     ''' </summary>
     Private Sub RecControl_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Try
+            RemoveHandler Application.ThreadException, AddressOf HandleThreadException
+            RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf HandleUnmanagedException
             If Not objPlayer Is Nothing Then
                 objPlayer.Stop()
                 objPlayer = Nothing
@@ -700,8 +714,8 @@ Public Class RecControl
     Private strLogText As String
     Private Sub DoLog(ByVal strLog As String, ByVal ParamArray arguments() As Object)
         ' Only the latest message is kept, so EventLog handlers must read LogText right away. The
-        ' message is a format string, so literal braces must be doubled.
-        strLogText = "RecControl: " & String.Format(strLog, arguments)
+        ' message is a format string only when arguments follow it.
+        strLogText = "RecControl: " & If(arguments.Length = 0, strLog, String.Format(strLog, arguments))
         RaiseEvent EventLog()
     End Sub
 

@@ -102,6 +102,8 @@ Partial Public Class uiFlashFrame
     End Sub
 
     Private Sub InitFlashTimer()
+        If tmFlash IsNot Nothing Then tmFlash.Dispose()
+        If tmFlashLong IsNot Nothing Then tmFlashLong.Dispose()
         tmFlash = New Timer
         tmFlash.Interval = iFlashIntervall
 
@@ -131,6 +133,7 @@ Partial Public Class uiFlashFrame
             RemoveHandler tmFlashLong.Tick, AddressOf tmFlashLong_Tick
         End If
         If cntrl IsNot Nothing Then
+            RemoveHandler cntrl.ParentChanged, AddressOf cntrl_ParentChanged
             RemoveHandler cntrl.SizeChanged, AddressOf cntrl_SizeChanged
             RemoveHandler cntrl.Move, AddressOf cntrl_Move
         End If
@@ -244,9 +247,11 @@ Partial Public Class uiFlashFrame
     Private Sub DeInit()
         If tmFlash IsNot Nothing Then
             tmFlash.Enabled = False
+            tmFlash.Dispose()
         End If
         If tmFlashLong IsNot Nothing Then
             tmFlashLong.Enabled = False
+            tmFlashLong.Dispose()
         End If
         [RemoveHandler]()
     End Sub
@@ -287,14 +292,15 @@ Partial Public Class uiFlashFrame
     End Sub
 
     Private Sub cntrlFlash_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
-        Dim pen As Pen = New Pen(colBorder, iBorderWidth)
-        ' The frame is drawn only during the visible part of a flash; otherwise this handler
-        ' draws nothing.
-        If bPaintFrame Then
-            With e.Graphics
-                .DrawRectangle(pen, rectFrame)
-            End With
-        End If
+        Using pen As Pen = New Pen(colBorder, iBorderWidth)
+            ' The frame is drawn only during the visible part of a flash; otherwise this handler
+            ' draws nothing.
+            If bPaintFrame Then
+                With e.Graphics
+                    .DrawRectangle(pen, rectFrame)
+                End With
+            End If
+        End Using
     End Sub
 
     Private Sub cntrl_ParentChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -304,8 +310,8 @@ Partial Public Class uiFlashFrame
     End Sub
 
     Private Sub uiFlashFrame_Disposed(ByVal sender As Object, ByVal e As EventArgs)
-        ' Stops both timers and unhooks every event, so the controls no longer call into this
-        ' component after disposal.
+        ' Stops and releases both timers and unhooks every event, so the controls no longer call
+        ' into this component after disposal.
         DeInit()
     End Sub
 

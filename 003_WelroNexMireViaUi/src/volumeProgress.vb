@@ -165,7 +165,9 @@ Public Class VolumeProgress
         g.SmoothingMode = SmoothingMode.AntiAlias
         If _BorderShow Then
             ' Width - 1 and Height - 1 keep the right and bottom edges inside the client area.
-            g.DrawRectangle(New Pen(_BorderColor), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using objPen As New Pen(_BorderColor)
+                g.DrawRectangle(objPen, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         End If
 
         Dim WidthLevel As Integer = 6
@@ -196,6 +198,8 @@ Public Class VolumeProgress
             ' Bars start at x = i * 8 + 1 and leave 1 px free at the top and bottom.
             g.FillRectangle(BrushActive, (i * LevelIndex + LevelMarginY), LevelMarginY, WidthLevel, Me.Height - 2 * LevelMarginY)
         Next i
+        Brush1.Dispose()
+        Brush2.Dispose()
         Brush2 = New SolidBrush(Color.FromArgb(128, 128, 0))
         Brush1 = New SolidBrush(Color.FromArgb(255, 255, 0))
         For i = LevelLowPos To LevelHighPos - 1
@@ -206,6 +210,8 @@ Public Class VolumeProgress
             End If
             g.FillRectangle(BrushActive, (i * LevelIndex + LevelMarginY), LevelMarginY, WidthLevel, Me.Height - 2 * LevelMarginY)
         Next i
+        Brush1.Dispose()
+        Brush2.Dispose()
 
         Brush2 = New SolidBrush(Color.FromArgb(128, 0, 0))
         Brush1 = New SolidBrush(Color.FromArgb(255, 0, 0))
@@ -217,6 +223,8 @@ Public Class VolumeProgress
             End If
             g.FillRectangle(BrushActive, (i * LevelIndex + LevelMarginY), LevelMarginY, WidthLevel, Me.Height - 2 * LevelMarginY)
         Next i
+        Brush1.Dispose()
+        Brush2.Dispose()
 
     End Sub
 

@@ -129,20 +129,60 @@ Public Class RecControlTests
         Ui.Run(Sub() rec.HandleButtonPress_Cancel())
         Assert.False(File.Exists(Stored(340, 440)))
         Ui.Close(rec)
+        ' Finishing while winding ends the wind, which would else move the next dictation's bar.
+        rec = Ready(350, 450)
+        Record(rec, 1000)
+        Ui.Run(Sub()
+                   rec.HandleButtonPress_First()
+                   rec.HandleButtonPress_Wind(2)
+                   rec.HandleButtonPress_Later()
+                   rec.Init(350, 450)
+               End Sub)
+        Thread.Sleep(500)
+        Assert.Equal(0, Ui.Run(Function() rec.barTime.Value))
+        Ui.Close(rec)
     End Sub
 
     <Fact>
-    Public Sub IPButtonPaintsAGradientFromLightToDarkGrey()
+    Public Sub AFailedUploadKeepsTheRecordingAndAFailedLoadLeavesTheRecorderNotReady()
+        Dim rec As RecControl = Ready(360, 460)
+        Dim iDone As Integer = 0
+        AddHandler rec.EventDictateDone, Sub() iDone += 1
+        Record(rec, 500)
+        Dim strUrl As String = rec.WebServiceURL
+        rec.WebServiceURL = "http://127.0.0.1:1/xrnetremote/XrDictateRemote.asmx"
+        Ui.Run(Sub() rec.HandleButtonPress_Ready())
+        Assert.Equal(0, iDone)
+        Assert.Equal(RecControl.enumStatus.eReady, rec.Status)
+        rec.WebServiceURL = strUrl
+        Ui.Run(Sub() rec.HandleButtonPress_Ready())
+        Assert.Equal(1, iDone)
+        Assert.True(New FileInfo(Stored(360, 460)).Length >= 16000)
+        rec.WebServiceURL = "http://127.0.0.1:1/xrnetremote/XrDictateRemote.asmx"
+        Ui.Run(Sub() rec.Init(360, 460))
+        Assert.Equal(RecControl.enumStatus.eNotReady, rec.Status)
+        Ui.Close(rec)
+    End Sub
+
+    <Fact>
+    Public Sub IPButtonPaintsAGradientFromLightToDarkGreyUnderItsCaption()
         Dim button As IPButton = Ui.Show(Of IPButton)()
-        Dim bitmap As Bitmap = Ui.Run(Function()
-                                          Dim b As New Bitmap(button.Width, button.Height)
-                                          button.DrawToBitmap(b, New Rectangle(0, 0, b.Width, b.Height))
-                                          Return b
-                                      End Function)
+        Dim paint As Func(Of Bitmap) = Function() Ui.Run(Function()
+                                                             Dim b As New Bitmap(button.Width, button.Height)
+                                                             button.DrawToBitmap(b, New Rectangle(0, 0, b.Width, b.Height))
+                                                             Return b
+                                                         End Function)
+        Dim bitmap As Bitmap = paint()
         Dim top As Color = bitmap.GetPixel(bitmap.Width \ 2, 0)
         Dim bottom As Color = bitmap.GetPixel(bitmap.Width \ 2, bitmap.Height - 1)
         Assert.InRange(CInt(top.R), 120, 126)
         Assert.InRange(CInt(bottom.R), 43, 49)
+        Ui.Run(Sub()
+                   button.Text = "WWW"
+                   button.ForeColor = Color.White
+               End Sub)
+        bitmap = paint()
+        Assert.Contains(Enumerable.Range(0, bitmap.Width), Function(x) bitmap.GetPixel(x, bitmap.Height \ 2).R > 200)
         Ui.Close(button)
     End Sub
 End Class
