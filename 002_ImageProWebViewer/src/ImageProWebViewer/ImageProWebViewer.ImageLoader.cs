@@ -70,7 +70,8 @@ namespace ImageProWebViewer
                 item.strURL = strURLParam;
                 item.Verify = iVerifyParam;
                 
-                queOrders.Enqueue(item);
+                // The worker thread takes orders from the same queue, so they take turns on it.
+                lock (queOrders) queOrders.Enqueue(item);
             }
             catch (Exception ex)
             {
@@ -84,7 +85,7 @@ namespace ImageProWebViewer
             {
                 // Drops pending orders. An order that has already been dequeued still reports its
                 // result.
-                queOrders.Clear();
+                lock (queOrders) queOrders.Clear();
             }
             catch (Exception ex)
             {
@@ -101,10 +102,15 @@ namespace ImageProWebViewer
             {
                 while (!(objBackgroundWorker.CancellationPending))
                 {
-                    if (queOrders.Count > 0)
+                    structImageOrder item = new structImageOrder();
+                    bool bOrder;
+                    lock (queOrders)
                     {
-                        structImageOrder item = queOrders.Dequeue();
-
+                        bOrder = queOrders.Count > 0;
+                        if (bOrder) item = queOrders.Dequeue();
+                    }
+                    if (bOrder)
+                    {
                         item.objImage = GetImage(item.strURL);
 
                         objBackgroundWorker.ReportProgress(item.iCode , item);
@@ -144,12 +150,15 @@ namespace ImageProWebViewer
 
             try
             {
-                WebClient wc = new WebClient();
-                Byte[] data = wc.DownloadData(strURL);
-                MemoryStream st = new MemoryStream(data);
-                retval = new Bitmap(st);
-                st.Close();
-                st.Dispose();
+                using (WebClient wc = new WebClient())
+                {
+                    Byte[] data = wc.DownloadData(strURL);
+                    MemoryStream st = new MemoryStream(data);
+                    // A bitmap needs its stream as long as it lives, so the copy is returned.
+                    using (Bitmap objStreamImage = new Bitmap(st)) retval = new Bitmap(objStreamImage);
+                    st.Close();
+                    st.Dispose();
+                }
             } 
             catch(Exception ex)
             {

@@ -918,7 +918,7 @@ namespace ImageProWebViewer
 
             // bestehendes Panel soll Höhe des Recorders annehmen
             grdViewerStudySeries.Top = recControl1.Top;
-            grdViewerStudySeries.Height = grdViewerStudySeries.Top - vergrößern;
+            grdViewerStudySeries.Height = vergrößern - grdViewerStudySeries.Top;
             
             grdViewerStudySeries.ClipSeparators = "| ";
             grdViewerStudySeries.Styles.Focus.Clear(StyleElementFlags.All);

@@ -79,10 +79,13 @@ namespace ImageProWebViewer
     {
       if (_objUI == null)
       {
-        _objUI = new ImageProWebViewer.Befund.UIReport();
-        _objUI.ReportsClass = this;
-        _objUI.FormClosed += new FormClosedEventHandler(_objUI_FormClosed);
-        _objUI.ShowDialog();
+        // A dialog shown modally is only hidden when it closes, so it is disposed here.
+        using (_objUI = new ImageProWebViewer.Befund.UIReport())
+        {
+          _objUI.ReportsClass = this;
+          _objUI.FormClosed += new FormClosedEventHandler(_objUI_FormClosed);
+          _objUI.ShowDialog();
+        }
       }
       else
       {
