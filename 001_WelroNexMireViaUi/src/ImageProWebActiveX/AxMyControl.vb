@@ -1,8 +1,10 @@
 Namespace ImageProWebActiveX
+<System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)> _
 Public Interface AxMyControl
     Sub ExecuteCommand(ByVal CommandID As Integer, ByVal CommandParam As String)
     Function ExecuteFunction(ByVal CommandID As Integer, ByVal CommandParam As String) As String
-    Event HandleEvent(ByVal EventID As Integer, ByVal EventParam As String)
+    ' The control's event reaches script clients through the method of the same name.
+    Sub HandleEvent(ByVal EventID As Integer, ByVal EventParam As String)
     Property WadoURL() As String
     Property UpdateURL() As String
     Property MinVersion() As Integer

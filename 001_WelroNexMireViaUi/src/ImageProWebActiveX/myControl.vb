@@ -88,6 +88,7 @@ Public Class myControl
             End If
         Catch ex As Exception
             Helper.Log(ex.ToString)
+            bUpdate = False
         End Try
 
         If bUpdate Then
@@ -213,8 +214,9 @@ Public Class myControl
 
             ' Component Category
             regkeyCat = regkeyCLSID.CreateSubKey("Implemented Categories")
-            regkeyCat.CreateSubKey("{7DD95801-9882-11CF-9FA9-00AA006C42C4}") ' Registers this Class into the CATID_Control category
-            regkeyCat.CreateSubKey("{7DD95802-9882-11CF-9FA9-00AA006C42C4}") ' Register this Class into the CATID_PersistsToPropertyBag category
+            regkeyCat.CreateSubKey("{7DD95801-9882-11CF-9FA9-00AA006C42C4}").Close() ' Registers this Class into the CATID_Control category
+            regkeyCat.CreateSubKey("{7DD95802-9882-11CF-9FA9-00AA006C42C4}").Close() ' Register this Class into the CATID_PersistsToPropertyBag category
+            regkeyCat.Close()
 
             InprocServer32 = regkeyCLSID.OpenSubKey("InprocServer32", True)
             InprocServer32.SetValue("CodeBase", System.Reflection.Assembly.GetExecutingAssembly().CodeBase)
@@ -237,8 +239,9 @@ Public Class myControl
 
             regkeyCLSID = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(strKey.ToString, True)
             regkeyCLSID.DeleteSubKey("Control", False)
-            regkeyCLSID.OpenSubKey("InprocServer32", True)
-            regkeyCLSID.DeleteSubKey("CodeBase", False)
+            Dim InprocServer32 As Microsoft.Win32.RegistryKey = regkeyCLSID.OpenSubKey("InprocServer32", True)
+            InprocServer32.DeleteValue("CodeBase", False)
+            InprocServer32.Close()
             regkeyCLSID.Close()
         Catch e As Exception
         End Try
@@ -283,6 +286,10 @@ Public Class myControl
                         End If
                         Helper.Log("Download File " + strFilename + " von " + strUrlname)
                         Dim strLocalName As String = Helper.AbsolutePath(strFilename)
+                        ' Every file of the update stays in the control's own folder.
+                        If Not System.IO.Path.GetFullPath(strLocalName).StartsWith(Helper.AbsolutePath("") & System.IO.Path.DirectorySeparatorChar, StringComparison.Ordinal) Then
+                            Throw New System.IO.IOException("Datei außerhalb des Programmordners: " & strFilename)
+                        End If
                         Dim fiFile As New System.IO.FileInfo(strLocalName)
                         If fiFile.Exists Then
                             If fiFile.IsReadOnly Then
