@@ -180,6 +180,15 @@ namespace ImageProWebViewer.Tests
                 viewer.Do(14);
                 Assert.False(IP.IsFolderOpen(3));
             }
+            using (Viewer viewer = new Viewer())
+            {
+                viewer.AddPatient();
+                viewer.Do(5);
+                // A folder that the engine opened by itself holds no folder data.
+                Ui.Run(() => IP.ipOpenFileFolder(0, "own.dcm"));
+                viewer.Do(14);
+                Assert.Equal(new[] { 21, 22, 23 }, Enumerable.Range(1, 3).Select(f => IP.GetFolderData(f).Single()).ToArray());
+            }
         }
 
         [Fact]

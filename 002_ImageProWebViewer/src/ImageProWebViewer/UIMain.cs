@@ -530,7 +530,8 @@ namespace ImageProWebViewer
                 {
                     if (IP.IsFolderOpen(iF))
                     {
-                        int[] iData = IP.GetFolderData(iF);
+                        // A folder opened from inside ImagePro has no folder data.
+                        int[] iData = IP.GetFolderData(iF) ?? new int[0];
                         
                         // Folder data can hold a study ID followed by series IDs, so a series
                         // counts as shown when any open folder lists it.
@@ -1028,7 +1029,7 @@ namespace ImageProWebViewer
                 // Folders without images are skipped, even if folder data was set for them.
                 if (IP.GetImageCount(nFolder) > 0)
                 {
-                    int[] lstIDs4Folder = IP.GetFolderData(nFolder);
+                    int[] lstIDs4Folder = IP.GetFolderData(nFolder) ?? new int[0];
 
                     foreach (int iId in lstIDs4Folder)
                     {
