@@ -620,12 +620,13 @@ Public Class RecControl
 
     ''' <summary>
     ''' The player and recorder come from shared Instance properties, so they are stopped when this
-    ''' control goes away.
+    ''' control goes away, as are a running wind and the logging of uncaught exceptions.
     ''' </summary>
     Private Sub RecControl_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Try
             RemoveHandler Application.ThreadException, AddressOf HandleThreadException
             RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf HandleUnmanagedException
+            HandleButtonPress_WindStop()
             If Not objPlayer Is Nothing Then
                 objPlayer.Stop()
                 objPlayer = Nothing
