@@ -105,6 +105,14 @@ Public Class RecControlTests
         Dim iDone As Integer = 0
         AddHandler rec.EventDictateDone, Sub() iDone += 1
         Record(rec, 700)
+        ' A failed upload keeps the recording, ready to be sent again, and the dictation open.
+        Dim strUrl As String = rec.WebServiceURL
+        Dim strUnreachable As String = "http://127.0.0.1:1/xrnetremote/XrDictateRemote.asmx"
+        rec.WebServiceURL = strUnreachable
+        Ui.Run(Sub() rec.HandleButtonPress_Ready())
+        Assert.Equal(0, iDone)
+        Assert.Equal(RecControl.enumStatus.eReady, rec.Status)
+        rec.WebServiceURL = strUrl
         Ui.Run(Sub() rec.HandleButtonPress_Ready())
         Assert.Equal(1, iDone)
         Assert.False(Ui.Run(Function() rec.Visible))
@@ -114,6 +122,10 @@ Public Class RecControlTests
         Ui.Close(rec)
         rec = Ready(320, 420)
         Assert.Equal(CInt(Math.Ceiling(iLength / 3200.0)), Ui.Run(Function() rec.barTime.Maximum))
+        ' A failed load leaves the recorder not ready, so nothing can be saved over the stored one.
+        rec.WebServiceURL = strUnreachable
+        Ui.Run(Sub() rec.Init(320, 420))
+        Assert.Equal(RecControl.enumStatus.eNotReady, rec.Status)
         Ui.Close(rec)
     End Sub
 
@@ -140,27 +152,6 @@ Public Class RecControlTests
                End Sub)
         Thread.Sleep(500)
         Assert.Equal(0, Ui.Run(Function() rec.barTime.Value))
-        Ui.Close(rec)
-    End Sub
-
-    <Fact>
-    Public Sub AFailedUploadKeepsTheRecordingAndAFailedLoadLeavesTheRecorderNotReady()
-        Dim rec As RecControl = Ready(360, 460)
-        Dim iDone As Integer = 0
-        AddHandler rec.EventDictateDone, Sub() iDone += 1
-        Record(rec, 500)
-        Dim strUrl As String = rec.WebServiceURL
-        rec.WebServiceURL = "http://127.0.0.1:1/xrnetremote/XrDictateRemote.asmx"
-        Ui.Run(Sub() rec.HandleButtonPress_Ready())
-        Assert.Equal(0, iDone)
-        Assert.Equal(RecControl.enumStatus.eReady, rec.Status)
-        rec.WebServiceURL = strUrl
-        Ui.Run(Sub() rec.HandleButtonPress_Ready())
-        Assert.Equal(1, iDone)
-        Assert.True(New FileInfo(Stored(360, 460)).Length >= 16000)
-        rec.WebServiceURL = "http://127.0.0.1:1/xrnetremote/XrDictateRemote.asmx"
-        Ui.Run(Sub() rec.Init(360, 460))
-        Assert.Equal(RecControl.enumStatus.eNotReady, rec.Status)
         Ui.Close(rec)
     End Sub
 
