@@ -10,243 +10,243 @@ namespace WelroNex.MireVia.Ui
     /// </summary>
     public class IP
     {
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipCloseAllFolders();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipCloseFolder(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipConvertImage(int nFolderID, int nImageID, int nFormat, int cx, int cy, string pPathName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipCopyAnnotation(int nFolderID, int nImageID, int nAnnoID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipCreateHelpWindow(string pHelpString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipDisplayBalloon(string pText, int nFolderID, int nImageID, int x, int y, int Density, int dwFlags);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipDrag();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipEnableMessageHandler(int nFolderID, int nImageID, int nMsgFilter, int pdwMsgFilter, IntPtr hInstance, int nResCursor);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipExecuteMenu(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipDestroy();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipDrawShade(IntPtr hDC, int top, int bottom, int ParentHeight, int Dstleft, int Dsttop, int Dstright, int Dstbottom);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetAnnotationInfo(int nFolderID, int nImageID, int nAnnoID, IntPtr pInfo);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetAnnotationText(int nFolderID, int nImageID, int nAnnoID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetAppRegistryKey();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetCheckMenuUI();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetConfiguration();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetContextHelpString();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetDicomPixels(int nFolderID, int nImageID, IntPtr pMetaInfo);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetEnableMenuUI();
-        [DllImport("imagepro.dll", EntryPoint="ipGetFolderData")]
+        [DllImport(strImageProDll, EntryPoint="ipGetFolderData")]
         private static extern int ipGetFolderData(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern IntPtr ipGetFont();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetImageName(int nFolderID, int nImageID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetFolderInfo(int nIndex, int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetFolderInfoString(int nIndex, int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetFolderName(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetFolderSelection();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetForeground();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetFTPPassword();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetFTPServer();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetFTPUser();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetHeaderValue(int nFolderID, int nImageID, string pKey);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern IntPtr ipGetHImageProWnd();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetImageInfo(int nIndex, int nFolderID, int nImageID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetImageInfoString(int nIndex, int nFolderID, int nImageID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetInfo(int nIndex);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetInfoString(int nIndex);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetKeyboardKey(int nMenuID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetLanguage();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetLicenseCompany();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetLicenseUser();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetLocalizerImagePathName();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetMenuID(int nID, string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetMenuStatus(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetModalDialog();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetOpenErrorMessage();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetPrintImageTitle();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetPrintJobID();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetPrintPageTitle();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetSaveFileExt();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetSaveModifiedFolder();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetSavePathName();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetSavePrompt();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetStatusLine();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetStatusText();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipGetStructFolderName(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipGetUserClose();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetVersionBuild();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetVersionMajor();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipGetVersionMinor();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipMakeChildWindow(IntPtr hWnd, int Position);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern string ipModifyMenuItem(int nIdCurrent, int nIdNew, string pTextNew);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipMoveFolder(int nIdFrom, int nIdTo);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipOpenImageFile(int nID, string pPathName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipOpenFileFolder(int nID, string pPathName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipOpenFileFolderExtList(int nID, string pPathName, string pExtList);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipOpenFolder(int nID, string pFolderName, int nCount);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipOpenImage(string pImageName, IntPtr pImageBuffer, int SizeImage, IntPtr pModifyBuffer, int SizeModify);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipOpenWorkFolder(int nID, string pFolderName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipPasteAnnotation(int nFolderID, int nImageID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipReplaceImageFile(int nFolderID, int nImageID, string pPathName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSaveAllFolders();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSaveFolder(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetAnnotationText(int nFolderID, int nImageID, int nAnnoID, int PosX, int PosY, string pText);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetAppRegistryKey(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetCheckMenuUI(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetConfiguration(string pBuffer);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetContextHelpString(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetDicomTag(int nFolderID, int Group, int Element, string pFormat);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetEnableMenuUI(bool bMode);
-        [DllImport("imagepro.dll", EntryPoint="ipSetFolderData")]
+        [DllImport(strImageProDll, EntryPoint="ipSetFolderData")]
         private static extern bool ipSetFolderData(int nID, int dwUserData);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetFolderInfo(int nIndex, int nID, int nValue);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetFolderInfoString(int nIndex, int nID, string pValue);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetFolderName(int nFolderID, string pFolderName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetFolderSelection(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetForeground(int Mode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetFTPPassword(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetFTPServer(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetFTPUser(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetImageInfo(int nIndex, int nFolderID, int nImageID, int nValue);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetImageInfoString(int nIndex, int nFolderID, int nImageID, string pValue);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetInfo(int nIndex, int nValue);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern int ipSetInfoString(int nIndex, string pValue);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipSetKeyboardKey(int nMenuID, int nKeyAndFlags);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetLocalizerPathName(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetLogo(int hInst, string nID, int Col1, int Col2, int Col3, int Col4);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetLogo(int hInst, int nID, int Col1, int Col2, int Col3, int Col4);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetMenuStatus(int nID, int nState);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetModalDialog(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetOpenErrorMessage(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetPrintImageTitle(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetPrintJobID(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetPrintPageTitle(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetSaveFileExt(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetSaveModifiedFolder(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetSavePathName(string pString);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetSavePrompt(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetStatusLine(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetStatusText(string pText);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetStructFolderName(int nFolderID, string pFolderName);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipSetUserClose(bool bMode);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipStart(IntPtr hEventSinkWnd);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipStop();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipWaitForFolderOpened(int nID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipFreeMem(IntPtr pMem);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipAddMenuItem(int nID, string pMenuText, int hInstance, int dwResID, string pToolTipText, bool bDefault);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipCancelFolderOpen(int nFolderID);
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipCancelWaitForFolderOpened();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern bool ipCreate();
-        [DllImport("imagepro.dll")]
+        [DllImport(strImageProDll)]
         public static extern void ipFunclog(string pMsg);
 
         /// <summary>
@@ -257,14 +257,12 @@ namespace WelroNex.MireVia.Ui
 
         public static void SetToForeGround()
         {
-            // Mode 1 matches IMA_FG_FOREGROUND in the IMAFG enum, which counts up from 0.
-            ipSetForeground(1);
+            ipSetForeground((int)IMAFG.IMA_FG_FOREGROUND);
         }
 
         public static void SetToHidden()
         {
-            // Mode 3 matches IMA_FG_HIDDEN in the IMAFG enum.
-            ipSetForeground(3);
+            ipSetForeground((int)IMAFG.IMA_FG_HIDDEN);
         }
 
         /// <summary>
