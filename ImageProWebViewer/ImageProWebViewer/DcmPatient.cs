@@ -43,10 +43,7 @@ namespace ImageProWebViewer
 
 	    public DcmStudy GetStudy(string strStudyUID)
 		{
-			DcmStudy ds = Studies.Find(s => s.StudyUID == strStudyUID);
-			if (ds != null) return ds;
-
-			return null;
+			return Studies.Find(s => s.StudyUID == strStudyUID);
 		}
 
 		/// <summary>

@@ -5,7 +5,7 @@ namespace ImageProWebViewer
 {
     public class DcmSeries
 	{
-        private List<DcmImage> _image = new List<DcmImage>();
+        private List<DcmImage> _images = new List<DcmImage>();
         public DcmStudy study;
 
 
@@ -18,13 +18,13 @@ namespace ImageProWebViewer
         public string SeriesText{get{return _seriesText;} set{_seriesText = value;}}
         public string SeriesNumber{get{return _seriesNr;} set{_seriesNr = value;}}
         public int InternalUID { get { return _iInternalUID; } set { _iInternalUID = value; } }
-        public List<DcmImage> Images { get { return _image; } }
+        public List<DcmImage> Images { get { return _images; } }
 
         public void AddImage(DcmImage img)
 		{
 			// DcmImage needs this back reference to build its links.
 			img.Series = this;
-			_image.Add(img);
+			_images.Add(img);
 		}
 
         public void ResetFilenames()
@@ -47,10 +47,7 @@ namespace ImageProWebViewer
 
         public DcmImage GetImage(string strImageUID)
 		{
-			DcmImage img = Images.Find(i => i.InstanceUID == strImageUID);
-			if (img != null) 
-				return img;
-			return null;
+			return Images.Find(i => i.InstanceUID == strImageUID);
 		}
 
         /// <summary>

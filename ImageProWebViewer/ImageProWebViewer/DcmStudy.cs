@@ -84,10 +84,7 @@ namespace ImageProWebViewer
 
         public DcmSeries GetSerie(string strSerieUID)
 		{
-			DcmSeries ds = Series.Find(s => s.SeriesUID == strSerieUID);
-			if (ds != null) return ds;
-
-			return null;
+			return Series.Find(s => s.SeriesUID == strSerieUID);
 		}
 
         /// <summary>

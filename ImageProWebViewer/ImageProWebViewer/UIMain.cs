@@ -145,7 +145,7 @@ namespace ImageProWebViewer
                 IP.ipSetSavePrompt(false);               //no save prompt if image is modified
                 IP.ipSetSaveModifiedFolder(false);       //no save of modified folder
                 IP.ipSetStatusLine(false);               //no status line at the bottom of the screen
-                IP.ipSetForeground(1);                   //ImageWeb in foreground
+                IP.ipSetForeground((int)IP.IMAFG.IMA_FG_FOREGROUND); //ImageWeb in foreground
                 IP.ipSetAppRegistryKey(@"Software\BrariVio\IPWeb");
                 Programm.Log("   ip-settings done");
 
@@ -291,7 +291,7 @@ namespace ImageProWebViewer
                 case RecControl.enumStatus.eNotReady:
                     break;
                 case RecControl.enumStatus.ePlaying:
-                    // In Idle the play key sends Stop, and only Ready starts playback.
+                    // While playing, the play key sends Stop, and only Ready starts playback.
                     recControl1.HandleButtonPress_Stop();
                     break;
                 case RecControl.enumStatus.eReady:
@@ -339,7 +339,7 @@ namespace ImageProWebViewer
                 case RecControl.enumStatus.eNotReady:
                     break;
                 case RecControl.enumStatus.ePlaying:
-                    // Winding forward and back with 2 / -2 is allowed only in Idle or Ready.
+                    // Winding forward and back with 2 / -2 is allowed only while playing or ready.
                     recControl1.HandleButtonPress_Wind(2);
                     break;
                 case RecControl.enumStatus.eReady:
@@ -594,16 +594,16 @@ namespace ImageProWebViewer
         {
             try
             {
-                List<int> lstExOpenedFolders = new List<int>();
+                List<int> lstUnOpenedFolders = new List<int>();
 
-                int iFolderCount1 = IP.GetFolderCount();
+                int iFolderCount = IP.GetFolderCount();
 
                 // (1) Ermittle alle nicht offenen Ordner
-                for (int iF = 0; iF < iFolderCount1; iF++)
+                for (int iF = 0; iF < iFolderCount; iF++)
                 {
                     if (!IP.IsFolderOpen(iF))
                     {
-                        lstExOpenedFolders.Add(iF);
+                        lstUnOpenedFolders.Add(iF);
                     }
                 }
 
@@ -613,19 +613,19 @@ namespace ImageProWebViewer
 
                 // The count is bounded by both the accession numbers and the free folders. For
                 // example, 3 accession numbers and 2 free folders open only the first two.
-                for (int iAcc = 0; iAcc < lstAccNbrs.Count && iAcc < lstExOpenedFolders.Count; iAcc++)
+                for (int iAcc = 0; iAcc < lstAccNbrs.Count && iAcc < lstUnOpenedFolders.Count; iAcc++)
                 {
                     // Erzeuge Liste aller Dateineamen, die die Kriterien erfüllen
                     // Übergebe sie zum Ordner
                     List<string> lstfn = new List<string>();
                     List<int> lstData = new List<int>();
-                    foreach (DcmStudy file in _dir.Patients[0].Studies)
+                    foreach (DcmStudy study in _dir.Patients[0].Studies)
                     {
-                        if (file.AccNr == lstAccNbrs[iAcc])
+                        if (study.AccNr == lstAccNbrs[iAcc])
                         {
-                            lstfn.Add(file.GetFiles());
-                            lstData.Add(file.InternalUID);
-                            lstData.AddRange(file.GetIDsOfSeries());
+                            lstfn.Add(study.GetFiles());
+                            lstData.Add(study.InternalUID);
+                            lstData.AddRange(study.GetIDsOfSeries());
                         }
                     }
 
@@ -634,7 +634,7 @@ namespace ImageProWebViewer
                     string strconcat = string.Join("|", lstfn.ToArray());
 
                     // Each accession number goes to the closed folder at the same list position.
-                    OpenFileFolder(lstExOpenedFolders[iAcc], strconcat, lstData.ToArray(), "all Images with AccNr "+ lstAccNbrs[iAcc]);
+                    OpenFileFolder(lstUnOpenedFolders[iAcc], strconcat, lstData.ToArray(), "all Images with AccNr "+ lstAccNbrs[iAcc]);
                 }
 
                 HighlightFoldersInGrid();
@@ -915,11 +915,11 @@ namespace ImageProWebViewer
         /// </summary>
         private void InitGrid()
         {
-            int vergrößern = grdViewerStudySeries.Bottom;
+            int iBottom = grdViewerStudySeries.Bottom;
 
             // bestehendes Panel soll Höhe des Recorders annehmen
             grdViewerStudySeries.Top = recControl1.Top;
-            grdViewerStudySeries.Height = vergrößern - grdViewerStudySeries.Top;
+            grdViewerStudySeries.Height = iBottom - grdViewerStudySeries.Top;
             
             grdViewerStudySeries.ClipSeparators = "| ";
             grdViewerStudySeries.Styles.Focus.Clear(StyleElementFlags.All);

@@ -19,7 +19,7 @@ namespace WelroNex.MireVia.Ui
             // Pre-incremented, so with the start value of 1 the first Store returns 2, then 3, and
             // so on. Clear does not reset the numbering.
             iNextID++;
-            _dicContainer.Add(iNextID, data); ;
+            _dicContainer.Add(iNextID, data);
 			return iNextID;
 		}
 		/// <summary>
