@@ -81,7 +81,7 @@ Public Class myControl
                 End If
             End If
             If bUpdate Then
-                btnUpdate.Visible() = True
+                btnUpdate.Visible = True
                 lblInfo.Visible = True
                 Me.Height = 40
                 Me.Width = 1000
@@ -316,8 +316,8 @@ Public Class myControl
                 For Each delFile As String In listFilesToRemove
                     System.IO.File.Delete(delFile)
                 Next
-                lblInfo.Visible() = False
-                btnUpdate.Visible() = False
+                lblInfo.Visible = False
+                btnUpdate.Visible = False
                 barProgress.Visible = False
                 Me.Height = 0
                 HandleLogEvent("Update erfolgreich durchgeführt")
@@ -329,8 +329,8 @@ Public Class myControl
                     System.IO.File.Move(delFile, delFile.Remove(delFile.Length - 4))
                 Next
                 lblInfo.Visible = True
-                lblInfo.Text() = "Das Update ist fehlgeschlagen. Versuchen Sie es bitte später nocheinmal oder deinstallieren und installieren Sie das ImageProWebViewerActiveX neu."
-                btnUpdate.Visible() = False
+                lblInfo.Text = "Das Update ist fehlgeschlagen. Versuchen Sie es bitte später nocheinmal oder deinstallieren und installieren Sie das ImageProWebViewerActiveX neu."
+                btnUpdate.Visible = False
                 barProgress.Visible = False
                 HandleLogEvent("Update nicht erfolgreich")
             End If
