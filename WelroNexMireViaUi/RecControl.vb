@@ -115,15 +115,15 @@ Public Class RecControl
     Public Property StartHidden() As HiddenState
         Get
             If bStartHidden Then
-                Return 1
+                Return HiddenState.Hide
             Else
-                Return 0
+                Return HiddenState.Show
             End If
 
         End Get
         Set(ByVal value As HiddenState)
             ' Any non-zero value hides the control at once. Cancel discards without uploading.
-            bStartHidden = (Not value = 0)
+            bStartHidden = (Not value = HiddenState.Show)
             If bStartHidden Then
                 Close(CloseState.Cancel)
             End If
@@ -299,7 +299,7 @@ Public Class RecControl
                 Case enumStatus.eReady
                     iWindDelta = iDelta
                     objWindTimer = New Timer
-                    objWindTimer.Interval = TimeSpan.FromMilliseconds(100).TotalMilliseconds
+                    objWindTimer.Interval = 100
                     AddHandler objWindTimer.Tick, AddressOf HandleWindTimerTick
                     objWindTimer.Enabled = True
                     objWindTimer.Start()
@@ -450,17 +450,13 @@ Public Class RecControl
         DoLog("Init fertig")
     End Sub
 
-    ''' <summary>
-    ''' Inside this method eState is the CloseState parameter, not the status field. The Select
-    ''' below and the upload call both use the parameter.
-    ''' </summary>
-    Public Sub Close(ByVal eState As CloseState)
+    Public Sub Close(ByVal eCloseState As CloseState)
         ' Playback, recording or winding is stopped first, so the stream no longer changes while
         ' it is copied and sent.
         btnStop_Click(Me, EventArgs.Empty)
         HandleButtonPress_WindStop()
 
-        Select Case eState
+        Select Case eCloseState
             Case CloseState.Cancel
                 DoLog("Close ( cancel )")
             Case CloseState.Ready, CloseState.ContinueLater
@@ -498,7 +494,7 @@ Public Class RecControl
                     Loop
                     ' The close state decides how the dictation is stored. The format is sent so
                     ' the audio can be read back with the same parameters in Init.
-                    xr.SetDictateCloseTmpFile(iCurrentPatid, iCurrentDiaid, UserIDInt, eState, strTmpFileName, objFormat.nSamplesPerSec, objFormat.wBitsPerSample, objFormat.nChannels)
+                    xr.SetDictateCloseTmpFile(iCurrentPatid, iCurrentDiaid, UserIDInt, eCloseState, strTmpFileName, objFormat.nSamplesPerSec, objFormat.wBitsPerSample, objFormat.nChannels)
                 Catch ex As Exception
                     DoLog("Close: " & ex.ToString & ", Stacktrace: " & Environment.StackTrace)
                     SetStatustext("Fehler beim Speichern")

@@ -164,8 +164,7 @@ Partial Public Class uiFlashFrame
     '------------------------------------------------------------------------
     Public Property Control() As Control
         Get
-            If cntrl IsNot Nothing Then Return cntrl
-            Return Nothing
+            Return cntrl
         End Get
         Set(ByVal Value As Control)
             Init(Value)

@@ -184,7 +184,7 @@ Public Class VolumeProgress
         ' fall below MinValue. With 25 bars and 0 to 255, Value 255 gives 26 * 255 / 256,
         ' about 25.9, which rounds to 26 and lights all bars; 128 gives 13; 0 gives none.
         ' Values below MinValue light nothing.
-        ValuePos = CType(System.Math.Round(CType(((LevelWidth + 1) * (iValue - iMin)), Double) / (iMax - iMin + 1)), Integer)
+        ValuePos = CType(System.Math.Round(((LevelWidth + 1) * (iValue - iMin)) / (iMax - iMin + 1)), Integer)
         LevelMarginX = 0
         ' In each zone Brush1 paints lit bars and Brush2 unlit ones.
         Brush2 = New SolidBrush(Color.FromArgb(0, 0, 128))
